@@ -1,0 +1,49 @@
+Partial Class MainForm
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents bbiPlaySourceVideo As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiRevealSourceFolder As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiCopySourcePath As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiResetCrop As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiCopyHtmlSelected As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiSelectAllHtml As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiCopyOutputWebmPath As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiCopyOutputPosterPath As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents bbiCopyComparisonText As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents pmPreview As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents pmHtmlResult As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents pmInputFile As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents splitMain As SplitContainer
+    Friend WithEvents lcLeft As DevExpress.XtraLayout.LayoutControl
+    Friend WithEvents txtInputPath As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblSourceSummary As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents cmbSizePreset As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents spnTargetMb As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents lblBitrateEstimate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents cmbCropPreset As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblOffsetValue As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents trkVerticalOffset As DevExpress.XtraEditors.TrackBarControl
+    Friend WithEvents rootLeft As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents grpSourceInfo As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lciInputPath As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lciSourceSummary As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents grpTargetSize As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lciSizePreset As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lciTargetMb As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lciBitrateEstimate As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents grpHeaderCrop As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lciCropPreset As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lciOffsetLabel As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lciVerticalOffset As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents emptySpaceLeft As DevExpress.XtraLayout.EmptySpaceItem
+    Friend WithEvents lcRight As DevExpress.XtraLayout.LayoutControl
+    Friend WithEvents picPreview As DevExpress.XtraEditors.PictureEdit
+    Friend WithEvents lblResultComparison As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents memoHtmlCode As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents rootRight As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents grpPreviewBox As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lciPicPreview As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents grpResultHtml As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lciResultComparison As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lciMemoHtml As DevExpress.XtraLayout.LayoutControlItem
+End Class
