@@ -63,8 +63,8 @@ Namespace Services
             Dim expectedHash = File.ReadAllText(checksumPath).Trim()
             Dim actualHash As String
             Using stream = File.OpenRead(zipPath)
-                Using sha256 = SHA256.Create()
-                    actualHash = BitConverter.ToString(sha256.ComputeHash(stream)).Replace("-", String.Empty)
+                Using hasher = SHA256.Create()
+                    actualHash = BitConverter.ToString(hasher.ComputeHash(stream)).Replace("-", String.Empty)
                 End Using
             End Using
 
