@@ -257,14 +257,16 @@ Namespace Services
                 Return "保存先のファイルパスに使用できない文字（"" < > | * ? : など）が含まれているか、パスの形式が正しくありません。［参照...］ボタンから保存先を選び直してください。"
             End If
 
-            ' Only drive-rooted or UNC paths pass, since GetFullPath would resolve a relative path
-            ' against the process's current directory.
+            ' Only drive-rooted or UNC paths pass (or "/"-rooted ones where "/" is the platform's
+            ' directory separator), since GetFullPath would resolve a relative path against the
+            ' process's current directory.
             Dim isDriveRooted = (outputPath.Length >= 3) _
                 AndAlso Char.IsLetter(outputPath(0)) _
                 AndAlso outputPath(1) = ":"c _
                 AndAlso (outputPath(2) = "\"c OrElse outputPath(2) = "/"c)
             Dim isUncRooted = outputPath.StartsWith("\\", StringComparison.Ordinal)
-            If Not isDriveRooted AndAlso Not isUncRooted Then
+            Dim isSlashRooted = IO.Path.DirectorySeparatorChar = "/"c AndAlso outputPath.StartsWith("/", StringComparison.Ordinal)
+            If Not isDriveRooted AndAlso Not isUncRooted AndAlso Not isSlashRooted Then
                 Return "保存先はドライブ名から始まるフルパス（例：C:\Users\…\header.webm）で指定してください。［参照...］ボタンから選ぶこともできます。"
             End If
 
