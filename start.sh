@@ -4,8 +4,8 @@
 # user places the Windows builds there by hand, and stubs/ is put on PATH for the explorer.exe stand-in.
 set -e
 here="$(cd "$(dirname "$0")" && pwd)"
-dotnet build -nologo -v q "$here/src" >/dev/null
-dotnet build -nologo -v q "$here/stubs/ffmpeg" >/dev/null
+dotnet build -nologo -v q "$here/src"
+dotnet build -nologo -v q "$here/stubs/ffmpeg"
 app="$here/src/bin/Debug"
 mkdir -p "$app/bin"
 cp "$here/stubs/ffmpeg/bin/Debug/ffmpeg.exe" "$here/stubs/ffmpeg/bin/Debug/ffprobe.exe" "$app/bin/"

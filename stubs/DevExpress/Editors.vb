@@ -201,14 +201,20 @@ Namespace DevExpress.XtraEditors
         End Function
     End Class
 
-    ''' <summary>Common base: the tooltip title and text shown through a ToolTipController.</summary>
+    ''' <summary>Common base: the tooltip title and text shown through a ToolTipController. A Panel,
+    ''' since Mono does not re-dock the children of a plain Control when docking resizes it.</summary>
     Public Class BaseControl
-        Inherits Control
+        Inherits Panel
 
         Private _toolTip As String = ""
         Private _toolTipTitle As String = ""
         Private _toolTipController As ToolTipController
         Public Property StyleController As Object
+
+        ''' <summary>The current size, as for a plain Control (a Panel would measure its children).</summary>
+        Public Overrides Function GetPreferredSize(proposedSize As Size) As Size
+            Return Size
+        End Function
 
         Public Property ToolTip As String
             Get
@@ -284,7 +290,7 @@ Namespace DevExpress.XtraEditors
             _prompt.Location = New Point(3, 3)
             _prompt.AutoSize = True
             AddHandler _prompt.Click, Sub() Box.Focus()
-            Controls.Add(_prompt)
+            Box.Controls.Add(_prompt)
             Controls.Add(Box)
             Size = New Size(100, 22)
             Dim menuStrip As New ContextMenuStrip()
@@ -361,15 +367,15 @@ Namespace DevExpress.XtraEditors
 
         Friend Overrides Sub OnPropertiesChanged()
             Box.ReadOnly = _properties.ReadOnly
-            Box.Font = _properties.Appearance.GetFont(Font)
+            Dim editFont As Font = _properties.Appearance.GetFont(Font)
+            If Not editFont.Equals(Box.Font) Then Box.Font = editFont
             _prompt.Font = Box.Font
-            _prompt.Text = _properties.NullValuePrompt
             UpdatePrompt()
         End Sub
 
         Private Sub UpdatePrompt()
+            _prompt.Text = _properties.NullValuePrompt
             _prompt.Visible = Box.Text.Length = 0 AndAlso Not String.IsNullOrEmpty(_properties.NullValuePrompt) AndAlso Not Box.Focused
-            If _prompt.Visible Then _prompt.BringToFront()
         End Sub
 
         Private Sub EditMenu_Opening(sender As Object, e As CancelEventArgs)
@@ -697,7 +703,7 @@ Namespace DevExpress.XtraEditors
                                            End Sub
         End Sub
 
-        Public Property AutoSizeMode As LabelAutoSizeMode
+        Public Shadows Property AutoSizeMode As LabelAutoSizeMode
             Get
                 Return _autoSizeMode
             End Get
@@ -829,6 +835,7 @@ Namespace DevExpress.XtraEditors
 
     Public Class PanelControl
         Inherits Panel
+        Implements ISupportInitialize
 
         Private _borderStyle As BorderStyles = BorderStyles.Default
 
@@ -851,10 +858,17 @@ Namespace DevExpress.XtraEditors
                 ControlPaint.DrawBorder(e.Graphics, ClientRectangle, SystemColors.ControlDark, ButtonBorderStyle.Solid)
             End If
         End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
     End Class
 
     Public Class SeparatorControl
         Inherits Control
+        Implements ISupportInitialize
 
         Private _lineColor As Color = SystemColors.ControlDark
 
@@ -878,6 +892,12 @@ Namespace DevExpress.XtraEditors
                 e.Graphics.DrawLine(pen, 0, y, Width, y)
             End Using
             MyBase.OnPaint(e)
+        End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
 
