@@ -1,0 +1,36 @@
+' The engine files in bin/ are replaced here and used by the other jobs' tests: no test runs in parallel.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>Runs against stubs/engine-server/engine-server.sh, which .ci/run starts before the tests.</summary>
+Public Class EngineSetupJobTests
+    ''' <summary>The served checksum file, in the stand-in server's state folder.</summary>
+    Private Shared ReadOnly ServedChecksumPath As String = Path.Combine(
+        If(Environment.GetEnvironmentVariable("TMPDIR"), "/tmp"), "engine-server-stand-in", "www", "ffmpeg", "builds", "ffmpeg-release-essentials.zip.sha256")
+
+    <Fact>
+    Public Async Function AutoSetupDownloadsVerifiesAndPlacesEngineThatProbesAClip() As Task
+        File.Delete(FfmpegLocator.FfmpegExePath)
+        File.Delete(FfmpegLocator.FfprobeExePath)
+
+        Await FfmpegAutoSetupService.SetupEngineAsync(Nothing, CancellationToken.None)
+
+        Assert.True(FfmpegLocator.AreToolsAvailable())
+        Dim info = Await New FfmpegService().ProbeVideoAsync(Clips.Make(Clips.NewFolder(), "clip.mp4", 1, withAudio:=False), CancellationToken.None)
+        Assert.Equal(320, info.Width)
+    End Function
+
+    <Fact>
+    Public Async Function ChecksumMismatchLeavesBinUntouched() As Task
+        Dim goodChecksum = File.ReadAllText(ServedChecksumPath)
+        Dim before = Directory.GetFiles(FfmpegLocator.BinDirectoryPath).ToDictionary(Function(f) f, Function(f) File.GetLastWriteTimeUtc(f))
+        File.WriteAllText(ServedChecksumPath, New String("0"c, 64))
+        Try
+            Dim ex = Await Assert.ThrowsAsync(Of InvalidOperationException)(Function() FfmpegAutoSetupService.SetupEngineAsync(Nothing, CancellationToken.None))
+            Assert.Contains("SHA-256 と一致しない", ex.Message)
+        Finally
+            File.WriteAllText(ServedChecksumPath, goodChecksum)
+        End Try
+        Dim after = Directory.GetFiles(FfmpegLocator.BinDirectoryPath).ToDictionary(Function(f) f, Function(f) File.GetLastWriteTimeUtc(f))
+        Assert.Equal(before, after)
+    End Function
+End Class
