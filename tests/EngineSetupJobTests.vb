@@ -20,6 +20,15 @@ Public Class EngineSetupJobTests
     End Function
 
     <Fact>
+    Public Async Function CancelDuringTheDownloadEndsCancelled() As Task
+        Using cts As New CancellationTokenSource()
+            Dim progress As New CancelOnDownload(cts)
+            Await Assert.ThrowsAnyAsync(Of OperationCanceledException)(Function() FfmpegAutoSetupService.SetupEngineAsync(progress, cts.Token))
+            Assert.True(progress.SawDownload)
+        End Using
+    End Function
+
+    <Fact>
     Public Async Function ChecksumMismatchLeavesBinUntouched() As Task
         Dim goodChecksum = File.ReadAllText(ServedChecksumPath)
         Dim before = Directory.GetFiles(FfmpegLocator.BinDirectoryPath).ToDictionary(Function(f) f, Function(f) File.GetLastWriteTimeUtc(f))
@@ -33,4 +42,22 @@ Public Class EngineSetupJobTests
         Dim after = Directory.GetFiles(FfmpegLocator.BinDirectoryPath).ToDictionary(Function(f) f, Function(f) File.GetLastWriteTimeUtc(f))
         Assert.Equal(before, after)
     End Function
+
+    ''' <summary>Cancels as soon as the download reports its first progress (5 to 80 percent).</summary>
+    Private Class CancelOnDownload
+        Implements IProgress(Of EngineSetupProgress)
+        Private ReadOnly _cts As CancellationTokenSource
+        Public SawDownload As Boolean
+
+        Public Sub New(cts As CancellationTokenSource)
+            _cts = cts
+        End Sub
+
+        Public Sub Report(value As EngineSetupProgress) Implements IProgress(Of EngineSetupProgress).Report
+            If value.Percent >= 5 AndAlso value.Percent < 80 Then
+                SawDownload = True
+                _cts.Cancel()
+            End If
+        End Sub
+    End Class
 End Class
