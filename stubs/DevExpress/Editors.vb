@@ -295,6 +295,8 @@ Namespace DevExpress.XtraEditors
             Size = New Size(100, 22)
             Dim menuStrip As New ContextMenuStrip()
             AddHandler menuStrip.Opening, AddressOf EditMenu_Opening
+            ' Mono's TextBox has a built-in ContextMenu that would be shown instead.
+            Box.ContextMenu = Nothing
             Box.ContextMenuStrip = menuStrip
             AddHandler Box.TextChanged, Sub(s, e)
                                             UpdatePrompt()
