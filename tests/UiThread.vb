@@ -1,17 +1,36 @@
-''' <summary>Runs test code on a thread of its own that pumps Windows Forms messages, as the program's UI thread does.</summary>
+''' <summary>
+''' Runs test code on one thread that pumps Windows Forms messages, as the program's UI thread does.
+''' All tests share it: Mono posts every await's continuation to the first thread that made a form.
+''' </summary>
 Public Module UiThread
+    Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)()
+    Private ReadOnly Worker As Thread = StartWorker()
+
+    Private Function StartWorker() As Thread
+        Dim worker As New Thread(Sub()
+                                     For Each action In Work.GetConsumingEnumerable()
+                                         action()
+                                     Next
+                                 End Sub) With {.IsBackground = True}
+        worker.SetApartmentState(ApartmentState.STA)
+        worker.Start()
+        Return worker
+    End Function
+
     Public Sub Run(action As Action)
         Dim failure As Exception = Nothing
-        Dim thread As New Thread(Sub()
-                                     Try
-                                         action()
-                                     Catch ex As Exception
-                                         failure = ex
-                                     End Try
-                                 End Sub)
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
-        thread.Join()
+        Using finished As New ManualResetEventSlim()
+            Work.Add(Sub()
+                         Try
+                             action()
+                         Catch ex As Exception
+                             failure = ex
+                         Finally
+                             finished.Set()
+                         End Try
+                     End Sub)
+            finished.Wait()
+        End Using
         If failure IsNot Nothing Then Throw New Exception("UI thread failed: " & failure.Message, failure)
     End Sub
 
