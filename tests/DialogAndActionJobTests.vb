@@ -207,6 +207,46 @@ Public Class DialogAndActionJobTests
         Assert.False(File.Exists(Path.ChangeExtension(clip, Nothing) & "_header.webm"))
     End Sub
 
+    <Fact>
+    Public Sub ConversionFailureOffersTheLogWhichShowsTheError()
+        Dim clip = Clips.Make(Clips.NewFolder(), "clip.mp4", 1, withAudio:=False)
+        UiThread.Run(Sub()
+                         Using form = OpenWithClip(clip), script As New UiScript()
+                             File.WriteAllText(clip, "no longer a video")
+                             Dim log As ConversionLogDialog = Nothing
+                             script.Post(form, Sub() form.bbiStartConvert.PerformClick()).Answer(DialogResult.Yes) _
+                                 .Until(Function()
+                                            log = TryCast(UiScript.OpenForm(Function(f) TypeOf f Is ConversionLogDialog), ConversionLogDialog)
+                                            If log Is Nothing Then Return False
+                                            Assert.Contains("エラー", log.memoLog.Text)
+                                            log.Close()
+                                            Return True
+                                        End Function)
+                             Assert.True(Run(script))
+                             Assert.Contains("変換ログを開いて詳細を確認しますか", script.Messages.Single())
+                             Assert.False(form.bbiCopyHtml.Enabled)
+                         End Using
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DeletedOutputIsReportedMissingAndItsFolderStillOpens()
+        Dim clip = Clips.Make(Clips.NewFolder(), "clip.mp4", 1, withAudio:=False)
+        Dim webm = Path.ChangeExtension(clip, Nothing) & "_header.webm"
+        UiThread.Run(Sub()
+                         Using form = OpenWithClip(clip), script As New UiScript()
+                             form.bbiStartConvert.PerformClick()
+                             Assert.True(PumpUntil(Function() form.bbiCopyHtml.Enabled, 60000), "no conversion result")
+                             File.Delete(webm)
+                             script.Post(form, Sub() form.bbiPlayOutputVideo.PerformClick()).Answer(DialogResult.OK) _
+                                   .Post(form, Sub() form.bbiOpenOutputFolder.PerformClick())
+                             Assert.True(Run(script))
+                             Assert.Contains("ファイルが見つかりませんでした", script.Messages.Single())
+                             Assert.True(PumpUntil(Function() File.Exists(ExplorerLog) AndAlso File.ReadAllLines(ExplorerLog).Last() = Path.GetDirectoryName(clip), 10000))
+                         End Using
+                     End Sub)
+    End Sub
+
     ''' <summary>Types the file name into Mono's save dialog and presses its save button.</summary>
     Private Shared Function SaveAs(filePath As String) As Boolean
         Dim dialog = UiScript.OpenForm(Function(f) f.GetType().Name = "DialogForm")
