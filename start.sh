@@ -13,4 +13,4 @@ export PATH="$here/stubs:$PATH"
 if [ -n "$DISPLAY" ]; then
     exec mono "$app/WebHeaderVideoOptimizer.exe" "$@"
 fi
-exec xvfb-run -a -s "-screen 0 1280x1024x24" mono "$app/WebHeaderVideoOptimizer.exe" "$@"
+exec xvfb-run -a -s "-ac -screen 0 1280x1024x24" mono "$app/WebHeaderVideoOptimizer.exe" "$@"
