@@ -10,7 +10,7 @@ Public Class DialogAndActionJobTests
         Environment.SetEnvironmentVariable("EXPLORER_LOG", ExplorerLog)
     End Sub
 
-    ''' <summary>Drops the file on the preview as a user does, then waits until the load has settled.</summary>
+    ''' <summary>Drops the file on the preview as a user does.</summary>
     Private Shared Sub DropFile(form As MainForm, filePath As String)
         Dim data As New DataObject(DataFormats.FileDrop, New String() {filePath})
         Dim onDragDrop = GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -30,10 +30,7 @@ Public Class DialogAndActionJobTests
                              form.Show()
                              Dim dialog As ConversionLogDialog = Nothing
                              script.Post(form, Sub() form.bbiShowLog.PerformClick()) _
-                                 .Until(Function()
-                                            dialog = TryCast(UiScript.OpenForm(Function(f) TypeOf f Is ConversionLogDialog), ConversionLogDialog)
-                                            Return dialog IsNot Nothing
-                                        End Function) _
+                                 .OnForm(Of ConversionLogDialog)(Sub(found) dialog = found) _
                                  .Post(form, Sub() dialog.btnCopyAll.PerformClick()).Answer(DialogResult.OK) _
                                  .Post(form, Sub() dialog.btnSaveFile.PerformClick()) _
                                  .Until(Function() SaveAs(saved)).Answer(DialogResult.OK) _
@@ -45,13 +42,10 @@ Public Class DialogAndActionJobTests
                                             Return True
                                         End Function) _
                                  .Post(form, Sub() form.bbiShowLog.PerformClick()) _
-                                 .Until(Function()
-                                            dialog = TryCast(UiScript.OpenForm(Function(f) TypeOf f Is ConversionLogDialog), ConversionLogDialog)
-                                            If dialog Is Nothing Then Return False
-                                            Assert.Equal("", dialog.memoLog.Text)
-                                            dialog.Close()
-                                            Return True
-                                        End Function)
+                                 .OnForm(Of ConversionLogDialog)(Sub(reopened)
+                                                                     Assert.Equal("", reopened.memoLog.Text)
+                                                                     reopened.Close()
+                                                                 End Sub)
                              Assert.True(Run(script), "steps left: " & String.Join(" | ", script.Messages))
                              Assert.Contains("コピー完了", script.Messages(0))
                              Assert.Contains("保存完了", script.Messages(1))
@@ -68,6 +62,14 @@ Public Class DialogAndActionJobTests
         form.Show()
         DropFile(form, clip)
         Assert.True(PumpUntil(Function() form.bbiStartConvert.Enabled), "the dropped clip did not load: " & form.bsiStatusMessage.Caption)
+        Return form
+    End Function
+
+    ''' <summary>Drops the clip on a new main window and converts it with the default choices.</summary>
+    Private Shared Function OpenConverted(clip As String) As MainForm
+        Dim form = OpenWithClip(clip)
+        form.bbiStartConvert.PerformClick()
+        Assert.True(PumpUntil(Function() form.bbiCopyHtml.Enabled, 60000), "no conversion result")
         Return form
     End Function
 
@@ -98,13 +100,11 @@ Public Class DialogAndActionJobTests
                              Dim estimateBefore = form.lblBitrateEstimate.Text
                              Dim dialog As SettingsDialog = Nothing
                              script.Post(form, Sub() form.bbiOpenSettings.PerformClick()) _
-                                 .Until(Function()
-                                            dialog = TryCast(UiScript.OpenForm(Function(f) TypeOf f Is SettingsDialog), SettingsDialog)
-                                            If dialog Is Nothing Then Return False
-                                            dialog.spnTrimStart.Value = 1D
-                                            dialog.spnTrimEnd.Value = 1.2D
-                                            Return True
-                                        End Function) _
+                                 .OnForm(Of SettingsDialog)(Sub(found)
+                                                                dialog = found
+                                                                dialog.spnTrimStart.Value = 1D
+                                                                dialog.spnTrimEnd.Value = 1.2D
+                                                            End Sub) _
                                  .Post(form, Sub() dialog.btnOk.PerformClick()).Answer(DialogResult.OK) _
                                  .Until(Function()
                                             Assert.True(dialog.Visible)
@@ -130,9 +130,7 @@ Public Class DialogAndActionJobTests
         Dim clip = Clips.Make(Clips.NewFolder(), "clip.mp4", 1, withAudio:=False)
         Dim webm = Path.ChangeExtension(clip, Nothing) & "_header.webm"
         UiThread.Run(Sub()
-                         Using form = OpenWithClip(clip), script As New UiScript()
-                             form.bbiStartConvert.PerformClick()
-                             Assert.True(PumpUntil(Function() form.bbiCopyHtml.Enabled, 60000), "no conversion result")
+                         Using form = OpenConverted(clip), script As New UiScript()
 
                              form.bbiCopyHtml.PerformClick()
                              Assert.Equal("コピー完了！", form.bbiCopyHtml.Caption)
@@ -171,18 +169,14 @@ Public Class DialogAndActionJobTests
                          UseTemporarySettingsFolder()
                          Using form As New MainForm(), script As New UiScript()
                              form.Show()
-                             Dim about As AboutForm = Nothing
                              script.Post(form, Sub() form.bbiOnlineManual.PerformClick()).Answer(DialogResult.OK) _
                                  .Post(form, Sub() form.bbiAbout.PerformClick()) _
-                                 .Until(Function()
-                                            about = TryCast(UiScript.OpenForm(Function(f) TypeOf f Is AboutForm), AboutForm)
-                                            If about Is Nothing Then Return False
-                                            Assert.Contains("WebM変換スタジオ", about.lblProductName.Text)
-                                            Assert.Matches("^バージョン \d+\.\d+\.\d+$", about.lblVersion.Text)
-                                            Assert.True(about.btnCheckUpdate.Visible AndAlso about.btnOfficialSite.Visible)
-                                            about.Close()
-                                            Return True
-                                        End Function)
+                                 .OnForm(Of AboutForm)(Sub(about)
+                                                           Assert.Contains("WebM変換スタジオ", about.lblProductName.Text)
+                                                           Assert.Matches("^バージョン \d+\.\d+\.\d+$", about.lblVersion.Text)
+                                                           Assert.True(about.btnCheckUpdate.Visible AndAlso about.btnOfficialSite.Visible)
+                                                           about.Close()
+                                                       End Sub)
                              Assert.True(Run(script))
                              Assert.Matches("ブラウザ起動エラー: .*https://\S+", script.Messages.Single().Replace(Environment.NewLine, " "))
                          End Using
@@ -213,15 +207,11 @@ Public Class DialogAndActionJobTests
         UiThread.Run(Sub()
                          Using form = OpenWithClip(clip), script As New UiScript()
                              File.WriteAllText(clip, "no longer a video")
-                             Dim log As ConversionLogDialog = Nothing
                              script.Post(form, Sub() form.bbiStartConvert.PerformClick()).Answer(DialogResult.Yes) _
-                                 .Until(Function()
-                                            log = TryCast(UiScript.OpenForm(Function(f) TypeOf f Is ConversionLogDialog), ConversionLogDialog)
-                                            If log Is Nothing Then Return False
-                                            Assert.Contains("エラー", log.memoLog.Text)
-                                            log.Close()
-                                            Return True
-                                        End Function)
+                                 .OnForm(Of ConversionLogDialog)(Sub(log)
+                                                                     Assert.Contains("エラー", log.memoLog.Text)
+                                                                     log.Close()
+                                                                 End Sub)
                              Assert.True(Run(script))
                              Assert.Contains("変換ログを開いて詳細を確認しますか", script.Messages.Single())
                              Assert.False(form.bbiCopyHtml.Enabled)
@@ -234,9 +224,7 @@ Public Class DialogAndActionJobTests
         Dim clip = Clips.Make(Clips.NewFolder(), "clip.mp4", 1, withAudio:=False)
         Dim webm = Path.ChangeExtension(clip, Nothing) & "_header.webm"
         UiThread.Run(Sub()
-                         Using form = OpenWithClip(clip), script As New UiScript()
-                             form.bbiStartConvert.PerformClick()
-                             Assert.True(PumpUntil(Function() form.bbiCopyHtml.Enabled, 60000), "no conversion result")
+                         Using form = OpenConverted(clip), script As New UiScript()
                              File.Delete(webm)
                              script.Post(form, Sub() form.bbiPlayOutputVideo.PerformClick()).Answer(DialogResult.OK) _
                                    .Post(form, Sub() form.bbiOpenOutputFolder.PerformClick())

@@ -27,6 +27,16 @@ Public Class UiScript
         Return Me
     End Function
 
+    ''' <summary>Waits for an open window of the type, then runs the action on it.</summary>
+    Public Function OnForm(Of T As Form)(action As Action(Of T)) As UiScript
+        Return Until(Function()
+                         Dim found = TryCast(OpenForm(Function(f) TypeOf f Is T), T)
+                         If found Is Nothing Then Return False
+                         action(found)
+                         Return True
+                     End Function)
+    End Function
+
     ''' <summary>Posts the action to the UI thread's queue, where it may open a modal window.</summary>
     Public Function Post(target As Control, action As Action) As UiScript
         Return Until(Function()
