@@ -17,6 +17,15 @@ Public Class DialogAndActionJobTests
         onDragDrop.Invoke(form.picPreview, New Object() {New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
     End Sub
 
+    ''' <summary>Types into the spin editor as a user does: click in its box, select all, type.</summary>
+    Private Shared Sub TypeInto(spin As DevExpress.XtraEditors.SpinEdit, text As String)
+        Dim upDown = spin.Controls(0)
+        upDown.Focus()
+        Dim box = upDown.Controls.OfType(Of TextBox)().Single()
+        box.SelectAll()
+        box.SelectedText = text
+    End Sub
+
     Private Shared Function Run(script As UiScript) As Boolean
         Return PumpUntil(Function() script.Done, 120000) AndAlso Not script.TimedOut
     End Function
@@ -99,28 +108,36 @@ Public Class DialogAndActionJobTests
                          Using form = OpenWithClip(clip), script As New UiScript()
                              Dim estimateBefore = form.lblBitrateEstimate.Text
                              Dim dialog As SettingsDialog = Nothing
+                             Dim shown As String() = Nothing
+                             ' Each OK is clicked after the typing, so the focus leaves the last field first.
                              script.Post(form, Sub() form.bbiOpenSettings.PerformClick()) _
                                  .OnForm(Of SettingsDialog)(Sub(found)
                                                                 dialog = found
-                                                                dialog.spnTrimStart.Value = 1D
-                                                                dialog.spnTrimEnd.Value = 1.2D
+                                                                TypeInto(dialog.spnTrimStart, "2")
+                                                                TypeInto(dialog.spnTrimEnd, "1")
+                                                                dialog.btnOk.Focus()
                                                             End Sub) _
                                  .Post(form, Sub() dialog.btnOk.PerformClick()).Answer(DialogResult.OK) _
                                  .Until(Function()
                                             Assert.True(dialog.Visible)
-                                            dialog.spnTrimEnd.Value = 2.5D
+                                            TypeInto(dialog.spnTrimStart, "1")
+                                            TypeInto(dialog.spnTrimEnd, "3")
+                                            dialog.btnOk.Focus()
+                                            shown = {dialog.spnTrimStart.Controls(0).Text, dialog.spnTrimEnd.Controls(0).Text}
                                             dialog.cmbCodec.SelectedIndex = 1
                                             dialog.chkRemoveAudio.Checked = False
                                             dialog.trkCrossfade.Value = 3
                                             Assert.Contains("ON（0.3 秒", dialog.lblCrossfadeValue.Text)
-                                            dialog.btnOk.PerformClick()
                                             Return True
-                                        End Function)
-                             Assert.True(Run(script))
+                                        End Function) _
+                                 .Post(form, Sub() dialog.btnOk.PerformClick()) _
+                                 .Until(Function() Not dialog.Visible)
+                             Assert.True(Run(script), "fields after the message: " & String.Join(" / ", shown))
+                             Assert.Equal({"1.00", "3.00"}, shown)
                              Assert.Contains("0.5 秒以上", script.Messages.Single())
                              Assert.False(dialog.Visible)
                              Assert.NotEqual(estimateBefore, form.lblBitrateEstimate.Text)
-                             Assert.Contains("1.20秒", form.lblBitrateEstimate.Text)
+                             Assert.Contains("1.70秒", form.lblBitrateEstimate.Text)
                          End Using
                      End Sub)
     End Sub

@@ -467,8 +467,19 @@ Namespace DevExpress.XtraEditors
     Public Class SpinEdit
         Inherits BaseEdit
 
-        Private ReadOnly _spin As New NumericUpDown()
+        Private ReadOnly _spin As New SpinBox()
         Public ReadOnly Property Properties As New RepositoryItemSpinEdit()
+
+        ''' <summary>Mono's NumericUpDown leaves ChangingText set when the text it writes is the one
+        ''' already shown, and then takes the next typed change for its own; it is cleared here.</summary>
+        Private Class SpinBox
+            Inherits NumericUpDown
+
+            Protected Overrides Sub UpdateEditText()
+                MyBase.UpdateEditText()
+                ChangingText = False
+            End Sub
+        End Class
 
         Public Sub New()
             Attach(Properties)
