@@ -787,9 +787,12 @@ Namespace DevExpress.XtraEditors
             If _borderStyle = BorderStyles.Simple OrElse _borderStyle = BorderStyles.Flat OrElse _borderStyle = BorderStyles.Style3D Then
                 ControlPaint.DrawBorder(e.Graphics, area, Appearance.GetBorderColor(SystemColors.ControlDark), ButtonBorderStyle.Solid)
             End If
-            Dim textArea As New Rectangle(area.X + Padding.Left, area.Y + Padding.Top, area.Width - Padding.Horizontal, area.Height - Padding.Vertical)
+            ' The text runs down to the bottom edge in whole lines (TextBoxControl): Japanese text in the
+            ' fallback fonts here takes taller lines than the designer's font, so a last line that fits
+            ' the label may need its bottom padding.
+            Dim textArea As New Rectangle(area.X + Padding.Left, area.Y + Padding.Top, area.Width - Padding.Horizontal, area.Height - Padding.Top)
             Dim fore As Color = If(Enabled, Appearance.GetForeColor(ForeColor), SystemColors.GrayText)
-            TextRenderer.DrawText(e.Graphics, Text, Appearance.GetFont(Font), textArea, fore, TextFlags)
+            TextRenderer.DrawText(e.Graphics, Text, Appearance.GetFont(Font), textArea, fore, TextFlags Or TextFormatFlags.TextBoxControl)
             MyBase.OnPaint(e)
         End Sub
     End Class

@@ -1,5 +1,5 @@
-' Stand-in for DevExpress.XtraLayout: the LayoutControl keeps its controls where the designer placed
-' them and paints the group frames, group captions and item texts of its Root group around them.
+' Stand-in for DevExpress.XtraLayout: the LayoutControl places each item's control in the item's
+' bounds and paints the group frames, group captions and item texts of its Root group around them.
 Imports DevExpress.Utils
 
 Namespace DevExpress.XtraLayout.Utils
@@ -106,7 +106,37 @@ Namespace DevExpress.XtraLayout
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
+            If _root IsNot Nothing Then ArrangeGroup(_root, Point.Empty)
             Invalidate()
+        End Sub
+
+        ''' <summary>Where a group's items start: inside its frame, below the caption, or inside its padding.</summary>
+        Private Shared Function ContentOrigin(group As LayoutControlGroup, origin As Point) As Point
+            Dim corner As New Point(origin.X + group.Location.X, origin.Y + group.Location.Y)
+            If group.GroupBordersVisible Then Return corner + New Size(GroupContentOffset)
+            Return New Point(corner.X + group.Padding.Left, corner.Y + group.Padding.Top)
+        End Function
+
+        ''' <summary>Gives each item's control the item's bounds less its padding and, where the item's
+        ''' text shows, less that text above or beside it (where PaintItemText draws it).</summary>
+        Private Sub ArrangeGroup(group As LayoutControlGroup, origin As Point)
+            Dim content = ContentOrigin(group, origin)
+            For Each item In group.Items
+                Dim subGroup = TryCast(item, LayoutControlGroup)
+                Dim controlItem = TryCast(item, LayoutControlItem)
+                If subGroup IsNot Nothing Then
+                    ArrangeGroup(subGroup, content)
+                ElseIf controlItem?.Control IsNot Nothing Then
+                    Dim cell As New Rectangle(content + New Size(item.Location), item.Size)
+                    Dim left As Integer = cell.Left + item.Padding.Left
+                    Dim top As Integer = cell.Top + item.Padding.Top
+                    If item.TextVisible AndAlso item.Text.Length > 0 Then
+                        Dim textSize = TextRenderer.MeasureText(item.Text, Font)
+                        If item.TextLocation = Locations.Top Then top += textSize.Height + 2 Else left += textSize.Width + 4
+                    End If
+                    controlItem.Control.Bounds = Rectangle.FromLTRB(left, top, cell.Right - item.Padding.Right, cell.Bottom - item.Padding.Bottom)
+                End If
+            Next
         End Sub
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
@@ -116,7 +146,7 @@ Namespace DevExpress.XtraLayout
 
         Private Sub PaintGroup(g As Graphics, group As LayoutControlGroup, origin As Point)
             Dim bounds As New Rectangle(origin.X + group.Location.X, origin.Y + group.Location.Y, group.Size.Width, group.Size.Height)
-            Dim content As Point
+            Dim content = ContentOrigin(group, origin)
             If group.GroupBordersVisible Then
                 Dim captionFont As Font = group.AppearanceGroup.GetFont(Font)
                 Dim captionHeight As Integer = TextRenderer.MeasureText("Ag", captionFont).Height
@@ -128,9 +158,6 @@ Namespace DevExpress.XtraLayout
                     g.FillRectangle(SystemBrushes.Control, captionArea)
                     TextRenderer.DrawText(g, group.Text, captionFont, captionArea.Location, group.AppearanceGroup.GetForeColor(ForeColor))
                 End If
-                content = New Point(bounds.X + GroupContentOffset.X, bounds.Y + GroupContentOffset.Y)
-            Else
-                content = New Point(bounds.X + group.Padding.Left, bounds.Y + group.Padding.Top)
             End If
             For Each item In group.Items
                 Dim subGroup = TryCast(item, LayoutControlGroup)
