@@ -121,7 +121,7 @@ Public Class DialogAndActionJobTests
                                  .Until(Function()
                                             Assert.True(dialog.Visible)
                                             TypeInto(dialog.spnTrimStart, "1")
-                                            TypeInto(dialog.spnTrimEnd, "3")
+                                            TypeInto(dialog.spnTrimEnd, "9")
                                             dialog.btnOk.Focus()
                                             shown = {dialog.spnTrimStart.Controls(0).Text, dialog.spnTrimEnd.Controls(0).Text}
                                             dialog.cmbCodec.SelectedIndex = 1

@@ -143,7 +143,18 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property Increment As Decimal = 1D
         Public Property IsFloatValue As Boolean
         Public Property MinValue As Decimal
+        Private _maxValue As Decimal
+
+        ''' <summary>The largest value; a change is handed to the editor, which clamps its value to it.</summary>
         Public Property MaxValue As Decimal
+            Get
+                Return _maxValue
+            End Get
+            Set(value As Decimal)
+                _maxValue = value
+                Owner?.OnPropertiesChanged()
+            End Set
+        End Property
     End Class
 
     Public Class RepositoryItemTrackBar
