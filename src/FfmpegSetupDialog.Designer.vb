@@ -61,7 +61,7 @@ Partial Class FfmpegSetupDialog
         Me.lblMessage.Appearance.Options.UseFont = True
         Me.lblMessage.Appearance.Options.UseForeColor = True
         Me.lblMessage.Appearance.Options.UseTextOptions = True
-        Me.lblMessage.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.NoWrap
+        Me.lblMessage.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
         Me.lblMessage.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.Vertical
         Me.lblMessage.Location = New System.Drawing.Point(20, 44)
         Me.lblMessage.Name = "lblMessage"
@@ -100,7 +100,7 @@ Partial Class FfmpegSetupDialog
         Me.lblError.Appearance.Options.UseFont = True
         Me.lblError.Appearance.Options.UseForeColor = True
         Me.lblError.Appearance.Options.UseTextOptions = True
-        Me.lblError.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.NoWrap
+        Me.lblError.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
         Me.lblError.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.Vertical
         Me.lblError.Location = New System.Drawing.Point(20, 166)
         Me.lblError.Name = "lblError"

@@ -43,6 +43,40 @@ Public Class EngineSetupJobTests
         Assert.Equal(before, after)
     End Function
 
+    <Fact>
+    Public Sub SetupDialogWrapsItsMessageAndALongError()
+        ' A package that is not a zip, served with its own hash, fails with a message wider than the error label.
+        Dim servedZip = ServedChecksumPath.Substring(0, ServedChecksumPath.Length - ".sha256".Length)
+        Dim goodZip = File.ReadAllBytes(servedZip)
+        Dim goodChecksum = File.ReadAllText(ServedChecksumPath)
+        Dim junk = Enumerable.Repeat(CByte(7), 4096).ToArray()
+        File.WriteAllBytes(servedZip, junk)
+        Using sha = System.Security.Cryptography.SHA256.Create()
+            File.WriteAllText(ServedChecksumPath, BitConverter.ToString(sha.ComputeHash(junk)).Replace("-", ""))
+        End Using
+        Try
+            UiThread.Run(Sub()
+                             Using dialog As New FfmpegSetupDialog(False)
+                                 dialog.Show()
+                                 Assert.True(ShowsWholeText(dialog.lblMessage), "message: " & dialog.lblMessage.Height)
+                                 dialog.btnStartSetup.PerformClick()
+                                 Assert.True(PumpUntil(Function() dialog.lblError.Visible, 60000))
+                                 Assert.Contains("展開できませんでした", dialog.lblError.Text)
+                                 Assert.True(ShowsWholeText(dialog.lblError), "error: " & dialog.lblError.Height)
+                             End Using
+                         End Sub)
+        Finally
+            File.WriteAllBytes(servedZip, goodZip)
+            File.WriteAllText(ServedChecksumPath, goodChecksum)
+        End Try
+    End Sub
+
+    ''' <summary>True when the label is tall enough for its text wrapped at its width.</summary>
+    Private Shared Function ShowsWholeText(label As DevExpress.XtraEditors.LabelControl) As Boolean
+        Dim wrapped = TextRenderer.MeasureText(label.Text, label.Appearance.Font, New Size(label.Width - label.Padding.Horizontal, Integer.MaxValue), TextFormatFlags.WordBreak Or TextFormatFlags.NoPrefix)
+        Return label.Height - label.Padding.Vertical >= wrapped.Height
+    End Function
+
     ''' <summary>Cancels as soon as the download reports its first progress (5 to 80 percent).</summary>
     Private Class CancelOnDownload
         Implements IProgress(Of EngineSetupProgress)

@@ -747,7 +747,7 @@ Namespace DevExpress.XtraEditors
 
         Private ReadOnly Property Wraps As Boolean
             Get
-                Return Appearance.TextOptions.WordWrap = WordWrap.Wrap OrElse _autoSizeMode = LabelAutoSizeMode.Vertical
+                Return Appearance.TextOptions.WordWrap = WordWrap.Wrap OrElse (_autoSizeMode = LabelAutoSizeMode.Vertical AndAlso Appearance.TextOptions.WordWrap = WordWrap.Default)
             End Get
         End Property
 
