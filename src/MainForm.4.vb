@@ -197,7 +197,7 @@ Partial Public Class MainForm
         _previewExtractCts = cts
 
         Try
-            Await Task.Delay(LeftPaneDefaultWidthLogical, cts.Token)
+            Await Task.Delay(PreviewRefreshDebounceMs, cts.Token)
             Await RefreshPreviewFrameAsync(timeSec, cts.Token)
         Catch ex As OperationCanceledException
             ' 新しい要求で取り消された場合は何もしない

@@ -20,6 +20,10 @@ Partial Public Class MainForm
     Private Const LeftPaneMaxWidthLogical As Integer = 260
     Private Const CustomSizePresetIndex As Integer = 4
     ''' <summary>
+    ''' How long a preview refresh waits for a newer request, in milliseconds.
+    ''' </summary>
+    Private Const PreviewRefreshDebounceMs As Integer = 250
+    ''' <summary>
     ''' These are lower-case extensions that include the leading dot.
     ''' </summary>
     Private Shared ReadOnly SupportedExtensions As String() = {".mp4", ".mov", ".webm", ".m4v", ".mkv"}
