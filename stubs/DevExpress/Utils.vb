@@ -53,8 +53,18 @@ Namespace DevExpress.Utils
     End Class
 
     Public Class AppearanceOptions
+        Private _useForeColor As Boolean
+        Friend Event Changed As EventHandler
         Public Property UseFont As Boolean
+        ''' <summary>Turned on and off at run time (an item's emphasis follows its state), so the owner repaints.</summary>
         Public Property UseForeColor As Boolean
+            Get
+                Return _useForeColor
+            End Get
+            Set(value As Boolean)
+                _useForeColor = value : RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
         Public Property UseBackColor As Boolean
         Public Property UseBorderColor As Boolean
         Public Property UseTextOptions As Boolean
@@ -69,6 +79,10 @@ Namespace DevExpress.Utils
         Public ReadOnly Property Options As New AppearanceOptions()
         Public ReadOnly Property TextOptions As New TextOptions()
         Public Event Changed As EventHandler
+
+        Public Sub New()
+            AddHandler Options.Changed, Sub() OnChanged()
+        End Sub
 
         Public Property Font As Font
             Get
