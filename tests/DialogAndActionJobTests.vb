@@ -170,8 +170,8 @@ Public Class DialogAndActionJobTests
 
                              form.bbiOpenOutputFolder.PerformClick()
                              form.bbiRevealSourceFolder.PerformClick()
-                             Assert.True(PumpUntil(Function() File.Exists(ExplorerLog) AndAlso File.ReadAllLines(ExplorerLog).Length >= 2, 10000))
-                             Assert.Equal({"/select," & webm, "/select," & clip}, File.ReadAllLines(ExplorerLog).Reverse().Take(2).Reverse())
+                             ' The two Explorer calls run side by side, so their lines may land in either order.
+                             Assert.True(PumpUntil(Function() File.Exists(ExplorerLog) AndAlso File.ReadAllLines(ExplorerLog).Reverse().Take(2).OrderBy(Function(line) line).SequenceEqual({"/select," & clip, "/select," & webm}.OrderBy(Function(line) line)), 10000))
 
                              script.Post(form, Sub() form.bbiPlayOutputVideo.PerformClick()).Answer(DialogResult.OK)
                              Assert.True(Run(script))
