@@ -9,9 +9,9 @@ Partial Public Class MainForm
     Inherits DevExpress.XtraEditors.XtraForm
 
     ' ============================================================================
-    '  F. ドラッグ＆ドロップ ＆ ファイル選択ダイアログ
+    '  ドラッグ＆ドロップ ＆ ファイル選択ダイアログ
     ' ============================================================================
-#Region "F. ドラッグ＆ドロップ ＆ ファイル選択ダイアログ"
+#Region "ドラッグ＆ドロップ ＆ ファイル選択ダイアログ"
 
     Private Async Sub HandleDroppedFile(droppedFile As String)
         ' Ignore drops during conversion or after the form is disposed.
@@ -26,7 +26,7 @@ Partial Public Class MainForm
     End Sub
 
     ' ----------------------------------------------------------------------------
-    '  F-2. 動画ファイル選択ダイアログ
+    '  動画ファイル選択ダイアログ
     ' ----------------------------------------------------------------------------
     Private Async Function OpenVideoDialogAsync() As Task
         If _isConverting Then Return
@@ -49,9 +49,9 @@ Partial Public Class MainForm
 #End Region
 
     ' ============================================================================
-    '  G. 動画読み込み / プレビュー
+    '  動画読み込み / プレビュー
     ' ============================================================================
-#Region "G. 動画読み込み / プレビュー"
+#Region "動画読み込み / プレビュー"
 
     Private Async Function LoadVideoSourceAsync(filePath As String) As Task
         If Not EnsureEngineReadyOrPrompt() Then Return
@@ -155,7 +155,7 @@ Partial Public Class MainForm
     End Function
 
     ' ----------------------------------------------------------------------------
-    '  G-5. 変換オプション詳細設定ダイアログ
+    '  変換オプション詳細設定ダイアログ
     ' ----------------------------------------------------------------------------
     Private Async Function OpenDetailedSettingsDialogAsync() As Task
         If _isConverting Then Return

@@ -59,7 +59,7 @@ Partial Public Class MainForm
     Private components As System.ComponentModel.IContainer
 
     ' ---------------------------------------------------------------------
-    ' 1. ライフサイクル
+    ' ライフサイクル
     ' ---------------------------------------------------------------------
 
     Public Sub New()
@@ -162,7 +162,7 @@ Partial Public Class MainForm
     End Sub
 
     ' ---------------------------------------------------------------------
-    ' 2. DPI 対応レイアウト
+    ' DPI 対応レイアウト
     ' ---------------------------------------------------------------------
 
     Protected Overrides Sub OnDpiChanged(e As DpiChangedEventArgs)

@@ -6,7 +6,7 @@ Imports WebHeaderVideoOptimizer.Models
 Namespace Services
 Public Class FfmpegService
 
-#Region " 内部1: ffprobeの出力JSON解析"
+#Region " ffprobeの出力JSON解析"
 
     Private Shared Function ParseProbeJson(ByVal inputPath As String, ByVal jsonText As String) As VideoSourceInfo
         Dim js As New JavaScriptSerializer()
@@ -166,7 +166,7 @@ Public Class FfmpegService
 
 #End Region
 
-#Region " 内部2: 進捗・共通ヘルパー"
+#Region " 進捗・共通ヘルパー"
 
     ''' <summary>
     ''' A Nothing progress sink silently drops the report.
@@ -237,7 +237,7 @@ Public Class FfmpegService
 
 #End Region
 
-#Region " 内部4: ffprobeによる動画情報解析API"
+#Region " ffprobeによる動画情報解析API"
 
     ''' <summary>ffprobeを呼び出して動画情報を取得する。</summary>
     Public Async Function ProbeVideoAsync(ByVal inputPath As String, ByVal ct As System.Threading.CancellationToken) As Task(Of VideoSourceInfo)
@@ -290,7 +290,7 @@ Public Class FfmpegService
 
 #End Region
 
-#Region " 内部5: ffmpegによるプレビュー取得API"
+#Region " ffmpegによるプレビュー取得API"
 
     ''' <summary>
     ''' 指定秒数のプレビューフレームを1枚PNGで取得し Bitmap として返す。
@@ -340,7 +340,7 @@ Public Class FfmpegService
 
 #End Region
 
-#Region " 内部6: 動画変換（2passエンコード）"
+#Region " 動画変換（2passエンコード）"
 
     ''' <summary>
     ''' Runs two encoder passes and then the poster. All validation runs before anything is created
