@@ -442,7 +442,7 @@ Partial Public Class MainForm
         _isConverting = converting
         cmbSizePreset.Enabled = Not converting
         ' The spinner is editable only for size preset index 4, and never during conversion.
-        spnTargetMb.Enabled = Not converting AndAlso cmbSizePreset.SelectedIndex = 4
+        spnTargetMb.Enabled = Not converting AndAlso cmbSizePreset.SelectedIndex = CustomSizePresetIndex
         cmbCropPreset.Enabled = Not converting
         trkVerticalOffset.Enabled = Not converting AndAlso cmbCropPreset.SelectedIndex > 0
         SyncActionEnabledStates()

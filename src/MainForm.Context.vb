@@ -66,7 +66,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub MemoHtmlCode_BeforeShowMenu(sender As Object, e As DevExpress.XtraEditors.Controls.BeforeShowMenuEventArgs)
-        Dim editMenu = TryCast(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem)
+        Dim editMenu = e.Menu
         If editMenu IsNot Nothing Then
             ' Emptying the editor's built-in items leaves only the shared popup, which is shown at
             ' the cursor instead.
@@ -78,7 +78,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub TxtInputPath_BeforeShowMenu(sender As Object, e As DevExpress.XtraEditors.Controls.BeforeShowMenuEventArgs)
-        Dim editMenu = TryCast(e.Menu, DevExpress.Utils.Menu.DXSubMenuItem)
+        Dim editMenu = e.Menu
         If editMenu IsNot Nothing Then
             editMenu.Items.Clear()
         End If
@@ -136,7 +136,7 @@ Partial Public Class MainForm
         bbiCopySourcePath.Enabled = hasSource
 
         ' Index 4 is Custom; only then can the size be typed in.
-        spnTargetMb.Enabled = Not _isConverting AndAlso cmbSizePreset.SelectedIndex = 4
+        spnTargetMb.Enabled = Not _isConverting AndAlso cmbSizePreset.SelectedIndex = CustomSizePresetIndex
     End Sub
 
     Private Function GetCurrentOutputWebmPath() As String
@@ -203,10 +203,10 @@ Partial Public Class MainForm
         ' The ratio is never below 1, so layouts never shrink under 96 DPI. For example, at 144
         ' DPI the ratio is 1.5, giving a minimum of 345, a maximum of 390 and a default of 375
         ' pixels.
-        Dim dpiRatio As Single = Math.Max(1.0F, CSng(Me.DeviceDpi / 96.0F))
-        Dim minLeftWidthPx As Integer = CInt(CSng(230) * dpiRatio)
-        Dim maxLeftWidthPx As Integer = CInt(CSng(260) * dpiRatio)
-        Dim defaultSplitterPx As Integer = CInt(CSng(250) * dpiRatio)
+        Dim dpiRatio As Single = Math.Max(1.0F, Me.DeviceDpi / 96.0F)
+        Dim minLeftWidthPx As Integer = CInt(LeftPaneMinWidthLogical * dpiRatio)
+        Dim maxLeftWidthPx As Integer = CInt(LeftPaneMaxWidthLogical * dpiRatio)
+        Dim defaultSplitterPx As Integer = CInt(LeftPaneDefaultWidthLogical * dpiRatio)
         splitMain.Panel1MinSize = minLeftWidthPx
         lcLeft.MaximumSize = New System.Drawing.Size(maxLeftWidthPx, 0)
         ' The upper bound is the smaller of the left panel's cap and the width left after
@@ -235,7 +235,7 @@ Partial Public Class MainForm
             Dim clampedTarget As Decimal = CDec(Math.Max(0.1, Math.Min(500.0, Math.Round(_userSettings.LastTargetSizeMb, 2))))
             spnTargetMb.Value = clampedTarget
             SyncSizePresetComboFromValue(Convert.ToDouble(clampedTarget))
-            spnTargetMb.Enabled = (cmbSizePreset.SelectedIndex = 4)
+            spnTargetMb.Enabled = (cmbSizePreset.SelectedIndex = CustomSizePresetIndex)
             ' Only index 1 means AV1; 0 and any unknown stored value fall back to VP9.
             _selectedCodec = If(_userSettings.LastCodecIndex = 1, Models.VideoCodecType.Av1, Models.VideoCodecType.Vp9)
 
@@ -327,9 +327,9 @@ Partial Public Class MainForm
             Return
         End If
 
-        Dim dpiRatio As Single = Math.Max(1.0F, CSng(Me.DeviceDpi / 96.0F))
-        Dim minLeftWidthPx As Integer = CInt(CSng(230) * dpiRatio)
-        Dim maxLeftWidthPx As Integer = CInt(CSng(260) * dpiRatio)
+        Dim dpiRatio As Single = Math.Max(1.0F, Me.DeviceDpi / 96.0F)
+        Dim minLeftWidthPx As Integer = CInt(LeftPaneMinWidthLogical * dpiRatio)
+        Dim maxLeftWidthPx As Integer = CInt(LeftPaneMaxWidthLogical * dpiRatio)
 
         If splitMain.Panel1MinSize <> minLeftWidthPx Then
             splitMain.Panel1MinSize = minLeftWidthPx
@@ -363,7 +363,7 @@ Partial Public Class MainForm
         ElseIf Math.Abs(rounded - 3.0) < 0.001 Then
             cmbSizePreset.SelectedIndex = 3
         Else
-            cmbSizePreset.SelectedIndex = 4 ' Custom
+            cmbSizePreset.SelectedIndex = CustomSizePresetIndex
         End If
     End Sub
 
@@ -587,7 +587,7 @@ Partial Public Class MainForm
         End Try
 
         ' The size editor is enabled only for Custom, and never during a conversion.
-        spnTargetMb.Enabled = (Not _isConverting AndAlso (index = 4))
+        spnTargetMb.Enabled = (Not _isConverting AndAlso (index = CustomSizePresetIndex))
 
         UpdateUiCalculations()
     End Sub
@@ -605,8 +605,7 @@ Partial Public Class MainForm
             Return
         End If
         ' Index 0 leaves the vertical offset unused.
-        Dim isFree As Boolean = (cmbCropPreset.SelectedIndex > 0)
-        trkVerticalOffset.Enabled = isFree
+        trkVerticalOffset.Enabled = (cmbCropPreset.SelectedIndex > 0)
         UpdateUiCalculations()
         ' The Reset Crop state depends on both the preset and the offset.
         SyncActionEnabledStates()

@@ -44,7 +44,7 @@ Partial Public Class MainForm
 
         ' Checked before the overwrite prompt, so the user is not asked to overwrite files for a
         ' conversion that cannot start.
-        If options.Codec = VideoCodecType.Av1 AndAlso Not FfmpegLocator.IsEncoderAvailable("libsvtav1") Then
+        If options.Codec = VideoCodecType.Av1 AndAlso Not FfmpegLocator.IsEncoderAvailable(FfmpegLocator.Av1EncoderName) Then
             AppendLog("選択された映像方式（AV1）は現在の動画変換エンジンで未対応のため、変換を中止しました。")
             XtraMessageBox.Show(Me,
                                 FfmpegLocator.BuildMissingAv1EncoderMessage(),

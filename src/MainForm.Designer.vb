@@ -985,7 +985,7 @@ Partial Class MainForm
         '
         Me.lciPicPreview.Control = Me.picPreview
         Me.lciPicPreview.Location = New System.Drawing.Point(0, 0)
-        Me.lciPicPreview.MinSize = New System.Drawing.Size(LeftPaneMaxWidthLogical, 220)
+        Me.lciPicPreview.MinSize = New System.Drawing.Size(260, 220)
         Me.lciPicPreview.Name = "lciPicPreview"
         Me.lciPicPreview.Size = New System.Drawing.Size(685, 372)
         Me.lciPicPreview.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom

@@ -358,7 +358,7 @@ Public Class FfmpegService
 
         ' The AV1 encoder is checked up front so a missing libsvtav1 fails before any temp files
         ' or outputs exist.
-        If options.Codec = VideoCodecType.Av1 AndAlso Not FfmpegLocator.IsEncoderAvailable("libsvtav1") Then
+        If options.Codec = VideoCodecType.Av1 AndAlso Not FfmpegLocator.IsEncoderAvailable(FfmpegLocator.Av1EncoderName) Then
             Throw New InvalidOperationException(FfmpegLocator.BuildMissingAv1EncoderMessage())
         End If
 
