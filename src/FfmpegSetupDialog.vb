@@ -73,9 +73,7 @@ Public Class FfmpegSetupDialog
     ''' otherwise the user is offered the one-click auto-setup.
     ''' </summary>
     Private Sub RefreshInitialView()
-        Dim arrived = FfmpegLocator.AreToolsAvailable()
-
-        If arrived Then
+        If FfmpegLocator.AreToolsAvailable() Then
             lblTitle.Text = "動画変換エンジンは準備完了しています"
             lblMessage.Text = "動画の読み込みと最適化変換をすぐにご利用いただけます。" &
                               "再セットアップが必要な場合のみ下のボタンを押してください。"

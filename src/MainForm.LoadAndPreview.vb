@@ -109,10 +109,9 @@ Partial Public Class MainForm
                 Else
                     suggestedDir = _userSettings.LastOutputDirectory
                 End If
-                Dim sourceDir As String = suggestedDir
                 Dim nameNoExt = Path.GetFileNameWithoutExtension(_currentSource.FilePath)
                 ' For example, D:\clips\intro.mov becomes <dir>\intro_header.webm.
-                _outputWebmPath = Path.Combine(sourceDir, nameNoExt & "_header.webm")
+                _outputWebmPath = Path.Combine(suggestedDir, nameNoExt & "_header.webm")
             Finally
                 _suppressOptionEvents = False
             End Try

@@ -400,7 +400,7 @@ Namespace Services
             End Try
         End Function
 
-        Private Shared Async Function DownloadFileWithProgressAsync(url As String, destinationZipPath As String, maxBytes As Long, progress As IProgress(Of EngineSetupProgress), ct As CancellationToken) As Task
+        Private Shared Async Function DownloadFileWithProgressAsync(url As String, destinationPath As String, maxBytes As Long, progress As IProgress(Of EngineSetupProgress), ct As CancellationToken) As Task
             Try
                 ' Adds TLS 1.2 to the enabled protocols unless the system default is in use. This
                 ' is a process-wide setting, and failures are ignored.
@@ -447,7 +447,7 @@ Namespace Services
                         Dim lastReportTick As Long = 0
 
                         Using responseStream = httpResponse.GetResponseStream()
-                            Using destinationStream As New FileStream(destinationZipPath, FileMode.Create, FileAccess.Write, FileShare.None, 81920, True)
+                            Using destinationStream As New FileStream(destinationPath, FileMode.Create, FileAccess.Write, FileShare.None, 81920, True)
                                 If responseStream Is Nothing Then Throw New InvalidOperationException("ダウンロードデータの読み取りに失敗しました。")
 
                                 While True

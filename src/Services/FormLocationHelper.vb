@@ -171,9 +171,9 @@ Namespace Services
             Dim primaryArea As Rectangle = Screen.PrimaryScreen.WorkingArea
             If w > primaryArea.Width Then w = primaryArea.Width
             If h > primaryArea.Height Then h = primaryArea.Height
-            Dim xx As Integer = primaryArea.Left + Math.Max(0, (primaryArea.Width - w) \ 2)
-            Dim yy As Integer = primaryArea.Top + Math.Max(0, (primaryArea.Height - h) \ 2)
-            Return New Rectangle(xx, yy, w, h)
+            Dim centeredX As Integer = primaryArea.Left + Math.Max(0, (primaryArea.Width - w) \ 2)
+            Dim centeredY As Integer = primaryArea.Top + Math.Max(0, (primaryArea.Height - h) \ 2)
+            Return New Rectangle(centeredX, centeredY, w, h)
         End Function
 
         ''' <summary>
@@ -190,9 +190,9 @@ Namespace Services
             ' size.
             If ownerForm Is Nothing OrElse ownerForm.IsDisposed Then
                 Dim workingArea As Rectangle = Screen.PrimaryScreen.WorkingArea
-                Dim xx As Integer = workingArea.Left + Math.Max(0, (workingArea.Width - childForm.Width) \ 2)
-                Dim yy As Integer = workingArea.Top + Math.Max(0, (workingArea.Height - childForm.Height) \ 2)
-                childForm.Location = New Point(xx, yy)
+                Dim centeredX As Integer = workingArea.Left + Math.Max(0, (workingArea.Width - childForm.Width) \ 2)
+                Dim centeredY As Integer = workingArea.Top + Math.Max(0, (workingArea.Height - childForm.Height) \ 2)
+                childForm.Location = New Point(centeredX, centeredY)
                 Return
             End If
 
@@ -205,30 +205,30 @@ Namespace Services
                                              ownerForm.Bounds,
                                              ownerForm.RestoreBounds)
 
-            Dim x2 As Integer = parentRect.Left + offsetPx
-            Dim y2 As Integer = parentRect.Top + offsetPx
+            Dim childX As Integer = parentRect.Left + offsetPx
+            Dim childY As Integer = parentRect.Top + offsetPx
 
             Dim currentScreen As Screen = Screen.FromControl(ownerForm)
             If currentScreen Is Nothing Then
                 currentScreen = Screen.PrimaryScreen
             End If
             Dim area As Rectangle = currentScreen.WorkingArea
-            If x2 + childForm.Width > area.Right Then
-                x2 = area.Right - childForm.Width
+            If childX + childForm.Width > area.Right Then
+                childX = area.Right - childForm.Width
             End If
-            If y2 + childForm.Height > area.Bottom Then
-                y2 = area.Bottom - childForm.Height
+            If childY + childForm.Height > area.Bottom Then
+                childY = area.Bottom - childForm.Height
             End If
             ' These checks run last, so a child larger than the area is aligned to the left and
             ' top.
-            If x2 < area.Left Then
-                x2 = area.Left
+            If childX < area.Left Then
+                childX = area.Left
             End If
-            If y2 < area.Top Then
-                y2 = area.Top
+            If childY < area.Top Then
+                childY = area.Top
             End If
 
-            childForm.Location = New Point(x2, y2)
+            childForm.Location = New Point(childX, childY)
         End Sub
 
         ''' <summary>
