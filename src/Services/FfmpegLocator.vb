@@ -109,12 +109,12 @@ Namespace Services
                         Return Nothing
                     End If
 
-                    Dim lines = stdOut.Result.Split({ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim lines = stdOut.Result.Split({ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
                     For Each line In lines
                         ' The second whitespace token of each line is kept. For example, "V....D
                         ' libsvtav1 SVT-AV1" adds "libsvtav1". Header lines add their own second
                         ' tokens too. Lookups ignore case.
-                        Dim parts = line.Split({" "c, ChrW(9)}, StringSplitOptions.RemoveEmptyEntries)
+                        Dim parts = line.Split({" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
                         If parts.Length >= 2 Then
                             encoderSet.Add(parts(1))
                         End If

@@ -9,14 +9,14 @@ Namespace Services
 ''' </summary>
 Public NotInheritable Class UserFriendlyErrorHelper
 
-    Private Const HResultSharingViolation As Integer = -2147024864
-    Private Const HResultLockViolation As Integer = -2147024863
-    Private Const HResultDiskFull As Integer = -2147024784
-    Private Const HResultHandleDiskFull As Integer = -2147024857
-    Private Const HResultNetworkPathNotFound As Integer = -2147024843
-    Private Const HResultNetworkNameNotFound As Integer = -2147024829
-    Private Const HResultNetworkUnreachable As Integer = -2147023665
-    Private Const HResultAccessDenied As Integer = -2147024891
+    Private Const HResultSharingViolation As Integer = &H80070020
+    Private Const HResultLockViolation As Integer = &H80070021
+    Private Const HResultDiskFull As Integer = &H80070070
+    Private Const HResultHandleDiskFull As Integer = &H80070027
+    Private Const HResultNetworkPathNotFound As Integer = &H80070035
+    Private Const HResultNetworkNameNotFound As Integer = &H80070043
+    Private Const HResultNetworkUnreachable As Integer = &H800704CF
+    Private Const HResultAccessDenied As Integer = &H80070005
 
     Private Sub New()
     End Sub
