@@ -22,7 +22,7 @@ Public Class AboutForm
         If _appIcon IsNot Nothing Then Me.Icon = _appIcon
 
         ' 製品名とバージョンの設定
-        lblProductName.Text = "ヘッダー動画 目標容量WebM変換スタジオ by WELDALIA"
+        lblProductName.Text = UiPalette.AppOfficialName
         Dim ver As Version = Assembly.GetExecutingAssembly().GetName().Version
         If ver IsNot Nothing Then
             lblVersion.Text = String.Format(CultureInfo.InvariantCulture, "バージョン {0}.{1}.{2}", ver.Major, ver.Minor, ver.Build)

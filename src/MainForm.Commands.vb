@@ -225,7 +225,7 @@ Partial Public Class MainForm
         )
 
         ' 切り抜き範囲外を暗転表示
-        Using darkOverlayBrush As New SolidBrush(Color.FromArgb(165, CInt(UiPalette.DarkCanvas.R), CInt(UiPalette.DarkCanvas.G), CInt(UiPalette.DarkCanvas.B)))
+        Using darkOverlayBrush As New SolidBrush(Color.FromArgb(165, UiPalette.DarkCanvas.R, UiPalette.DarkCanvas.G, UiPalette.DarkCanvas.B))
             ' The top and bottom bands span the full width, while the left and right bands span
             ' only the crop height. No area is filled twice, which would stack the alpha and
             ' darken the corners more.
@@ -278,7 +278,7 @@ Partial Public Class MainForm
                 textSize.Width + 14.0F,
                 textSize.Height + 6.0F
             )
-            Using backBrush As New SolidBrush(Color.FromArgb(215, CInt(UiPalette.MainNavy.R), CInt(UiPalette.MainNavy.G), CInt(UiPalette.MainNavy.B)))
+            Using backBrush As New SolidBrush(Color.FromArgb(215, UiPalette.MainNavy.R, UiPalette.MainNavy.G, UiPalette.MainNavy.B))
                 Using textBrush As New SolidBrush(Color.White)
                     g.FillRectangle(backBrush, labelBackRect)
                     g.DrawString(infoText, labelFont, textBrush, labelBackRect.X + 7.0F, labelBackRect.Y + 3.0F)

@@ -54,7 +54,7 @@ Public Class ConvertResult
             If SourceSizeBytes <= 0 Then Return 0
             ' If the output is larger than the source, the result is negative: 10 MB to 2.5 MB
             ' gives 75, and 2 MB to 3 MB gives -50.
-            Return (1.0 - (OutputWebmBytes / CDbl(SourceSizeBytes))) * 100.0
+            Return (1.0 - (OutputWebmBytes / SourceSizeBytes)) * 100.0
         End Get
     End Property
 

@@ -161,7 +161,7 @@ Namespace Services
                     targetAspect = 16.0 / 9.0
             End Select
 
-            Dim sourceAspect = CDbl(srcWidth) / CDbl(srcHeight)
+            Dim sourceAspect = srcWidth / srcHeight
             Dim vOffset = Math.Max(0.0, Math.Min(1.0, verticalOffsetPercent / 100.0))
 
             Dim cropW As Integer

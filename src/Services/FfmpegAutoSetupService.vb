@@ -483,7 +483,7 @@ Namespace Services
                                         Dim downloadedMb = downloadedBytes / 1048576.0
                                         If totalBytes > 0 Then
                                             Dim totalMb = totalBytes / 1048576.0
-                                            Dim ratio = Math.Max(0.0, Math.Min(1.0, CDbl(downloadedBytes) / CDbl(totalBytes)))
+                                            Dim ratio = Math.Max(0.0, Math.Min(1.0, downloadedBytes / totalBytes))
                                             ' Maps the download into 5–80. For example, 40 MB of
                                             ' 100 MB gives 5 + 30 = 35, and a full download gives
                                             ' 80.
