@@ -171,7 +171,7 @@ Public Class DialogAndActionJobTests
                              form.bbiOpenOutputFolder.PerformClick()
                              form.bbiRevealSourceFolder.PerformClick()
                              ' The two Explorer calls run side by side, so their lines may land in either order.
-                             Assert.True(PumpUntil(Function() File.Exists(ExplorerLog) AndAlso File.ReadAllLines(ExplorerLog).Reverse().Take(2).OrderBy(Function(line) line).SequenceEqual({"/select," & clip, "/select," & webm}.OrderBy(Function(line) line)), 10000))
+                             Assert.True(PumpUntil(Function() File.Exists(ExplorerLog) AndAlso New HashSet(Of String)(File.ReadAllLines(ExplorerLog).Reverse().Take(2)).SetEquals({"/select," & webm, "/select," & clip}), 10000))
 
                              script.Post(form, Sub() form.bbiPlayOutputVideo.PerformClick()).Answer(DialogResult.OK)
                              Assert.True(Run(script))
