@@ -64,6 +64,23 @@ Public Class LoadConvertJobTests
     End Function
 
     <Fact>
+    Public Async Function CrossfadeAfterATrimBetweenTwoFramesFinishes() As Task
+        Dim folder = Clips.NewFolder()
+        Dim clip = Clips.Make(folder, "clip.mp4", 4, withAudio:=False)
+        Dim source = Await _service.ProbeVideoAsync(clip, CancellationToken.None)
+        Dim options As New ConvertOptions With {.InputFilePath = clip, .OutputWebmPath = Path.Combine(folder, "clip_header.webm"), .TargetSizeMb = 0.2,
+                                                .TrimStartSec = 0.5, .TrimEndSec = 3.5, .LoopCrossfadeSec = 0.5}
+        ' A hang in pass 1 is cut off by the bound and fails the test as a cancellation.
+        Using bound As New CancellationTokenSource(TimeSpan.FromSeconds(60))
+            Dim result = Await _service.ConvertHeaderVideoAsync(source, options, Nothing, bound.Token)
+
+            Dim output = Await _service.ProbeVideoAsync(result.OutputWebmPath, CancellationToken.None)
+            Assert.InRange(output.DurationSec, 2.3, 2.7)
+            Assert.True(File.Exists(options.OutputPosterWebpPath))
+        End Using
+    End Function
+
+    <Fact>
     Public Async Function CancelDuringTheEncodeLeavesNoOutputs() As Task
         Dim folder = Clips.NewFolder()
         Dim clip = Clips.Make(folder, "long.mp4", 20, withAudio:=False)

@@ -175,7 +175,7 @@ Public Class FfmpegCommandBuilderTests
         Dim o = Opts(removeAudio:=False)
         o.TrimStartSec = 2 : o.TrimEndSec = 12 : o.LoopCrossfadeSec = 1.0
         Dim args = FfmpegCommandBuilder.BuildEncodePassArgs(Src(True, 20), o, pass, "/tmp/log")
-        Dim video = "[0:v]crop=1920:1080:0:0,setsar=1,format=yuv420p,split=2[vmain][vhead];[vhead]trim=0:1.000,setpts=PTS-STARTPTS[vh];" &
+        Dim video = "[0:v]crop=1920:1080:0:0,setsar=1,setpts=PTS-STARTPTS,format=yuv420p,split=2[vmain][vhead];[vhead]trim=0:1.000,setpts=PTS-STARTPTS[vh];" &
                     "[vmain]trim=1.000:10.000,setpts=PTS-STARTPTS[vm];[vm][vh]xfade=transition=fade:duration=1.000:offset=8.000,format=yuv420p[vout]"
         Dim audio = ";[0:a]asplit=2[amain][ahead];[ahead]atrim=0:1.000,asetpts=PTS-STARTPTS[ah];" &
                     "[amain]atrim=1.000:10.000,asetpts=PTS-STARTPTS[am];[am][ah]acrossfade=d=1.000[aout]"

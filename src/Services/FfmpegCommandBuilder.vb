@@ -61,9 +61,11 @@ Namespace Services
                 Dim mainDur = Math.Max(0.05, clipDur - 2.0 * xfSec)
                 Dim filterComplex As New System.Text.StringBuilder()
                 ' Both branches come from one split after the format conversion, so xfade receives
-                ' inputs of equal size and pixel format.
+                ' inputs of equal size and pixel format. The timestamps start at 0 before the split:
+                ' after an input seek the first frame may not, and the head would then hold a frame
+                ' fewer than the fade, so xfade would wait for good.
                 filterComplex.AppendFormat(CultureInfo.InvariantCulture,
-                    "[0:v]{0},format=yuv420p,split=2[vmain][vhead];" &
+                    "[0:v]{0},setpts=PTS-STARTPTS,format=yuv420p,split=2[vmain][vhead];" &
                     "[vhead]trim=0:{1:F3},setpts=PTS-STARTPTS[vh];" &
                     "[vmain]trim={1:F3}:{2:F3},setpts=PTS-STARTPTS[vm];" &
                     "[vm][vh]xfade=transition=fade:duration={1:F3}:offset={3:F3},format=yuv420p[vout]",
